@@ -105,7 +105,7 @@ Module mdUpdateOnline
         wsOperation = wsURI + "#" + wsMethodName
 
         Dim wsURL As String
-        wsURL = "http://www.vendor-updates.example/ECUS/SoapListener/ECUSUpdateOnline.asp"
+        wsURL = My.Settings.UpdateOnlineURL
 
         'Gọi phương thức Open của hdResponse
         hdResponse.Open("POST", wsURL, False)
@@ -127,7 +127,7 @@ Module mdUpdateOnline
     Public Function SendRequest1(ByVal oMsgDOM As Xml.XmlDocument) As String
         Dim xmlHTTP1 As Object
         Dim blnKetQua As Boolean
-        Dim KQ1 As String = ""
+        Dim KQ1 As String = SendRequest(oMsgDOM)
         Return KQ1
     End Function
 
