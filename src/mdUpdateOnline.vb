@@ -125,10 +125,7 @@ Module mdUpdateOnline
         Return strResponse
     End Function
     Public Function SendRequest1(ByVal oMsgDOM As Xml.XmlDocument) As String
-        Dim xmlHTTP1 As Object
-        Dim blnKetQua As Boolean
-        Dim KQ1 As String = SendRequest(oMsgDOM)
-        Return KQ1
+        Return SendRequest(oMsgDOM)
     End Function
 
     Function CatChuoiZero(ByVal value As String) As String
