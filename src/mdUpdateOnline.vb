@@ -68,22 +68,18 @@ Module mdUpdateOnline
     Public Function KQPro(ByVal KQ As String) As String
         Dim xmlDOM As Xml.XmlDocument
         Dim xmlElem As Xml.XmlElement
-        Dim blnKetQua As String
         Dim kq1 As String
         xmlDOM = New Xml.XmlDocument()
         Try
             xmlDOM.LoadXml(KQ)
         Catch ex As System.Exception
-            blnKetQua = ""
-            Return blnKetQua
+            Return ""
         End Try
         xmlElem = xmlDOM.SelectSingleNode("Root")
         kq1 = xmlElem.GetAttribute("Ok")
         If kq1 = "yes" Then
-            blnKetQua = True
             kq1 = xmlDOM.InnerText
         Else
-            blnKetQua = False
             kq1 = ""
         End If
         KQPro = kq1
