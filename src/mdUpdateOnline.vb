@@ -125,14 +125,11 @@ Module mdUpdateOnline
     End Function
 
     Function CatChuoiZero(ByVal value As String) As String
-        Dim KQ As String
         Dim chuoi As String
-        Dim stChuoi As Long
         Dim soRong As Long
         Dim N As Integer
         If IsDBNull(value) Then Return ""
         chuoi = value
-        stChuoi = value.Length
         soRong = value.IndexOf(".")
         If soRong < 0 Then
             CatChuoiZero = value
@@ -147,11 +144,9 @@ Module mdUpdateOnline
             If soRong = (chuoi.Length - 1) Then
                 chuoi = chuoi.Substring(0, chuoi.Length - 1)
             End If
-            KQ = chuoi
             Return chuoi
         Else
-            KQ = chuoi
-            Return KQ
+            Return chuoi
         End If
 
     End Function
